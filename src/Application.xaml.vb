@@ -1,0 +1,3 @@
+Partial Public Class Application
+    Inherits System.Windows.Application
+End Class
