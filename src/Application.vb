@@ -7,6 +7,9 @@ Partial Public Class Application
         InitializeInstance(Me)
     End Sub
 
+    Partial Private Sub InitializeInstance(instance As Application)
+    End Sub
+
     <System.Diagnostics.DebuggerHidden()> _
     Friend Function GetAssemblyInfo() As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
         ' Describes the assembly holding this code, not whichever assembly calls it.
@@ -17,7 +20,7 @@ Partial Public Class Application
     '''InitializeComponent
     '''</summary>
     Public Sub InitializeComponent()
-        MyBase.StartupUri = New System.Uri("MainWindow.vb", System.UriKind.Relative)
+        MyBase.StartupUri = New System.Uri("MainWindow.xaml", System.UriKind.Relative)
     End Sub
 
     ''' <summary>

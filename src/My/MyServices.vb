@@ -85,6 +85,9 @@ Namespace My
                 InitializeInstance(Me)
             End Sub
 
+            Partial Private Sub InitializeInstance(instance As MainWindowHolder)
+            End Sub
+
             <EditorBrowsable(EditorBrowsableState.Never)> _
             Public Overrides Function Equals(ByVal o As Object) As Boolean
                 Return MyBase.Equals(o)
