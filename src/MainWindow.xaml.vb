@@ -130,9 +130,10 @@ Public Partial Class MainWindow
 				End While 
 			End Using 
 		Catch ex As Exception
+			Status = ex.Message
 		End Try
-		' If the read fails, the counts gathered up to that point are returned, and all zeros if
-		' the file never opened.
+		' If the read fails, the status shows why, and the counts gathered up to that point are
+		' returned, all zeros if the file never opened.
 		Return res
 	End Function
 	
@@ -143,9 +144,9 @@ Public Partial Class MainWindow
 	Private Delegate Sub DrawCallback()
 
 	Private Sub BeginDrawing
-		' With no file chosen, toggling the log scale only sets the status and draws nothing.
+		' With no file chosen, toggling the log scale only clears the status and draws nothing.
 		If FileForAnalyze is Nothing then
-			Status = "Retrieving data... please, wait...."
+			Status = String.Empty
 			return
 		End If
 		me.Dispatcher.BeginInvoke(DispatcherPriority.Normal, New DrawCallback(AddressOf DoDrawing))

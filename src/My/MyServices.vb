@@ -43,7 +43,7 @@ Namespace My
         Partial Friend NotInheritable Class MainWindowHolder
 
             ''' <summary>
-            ''' Kept per thread, so the guard below only sees windows created on the calling thread.
+            ''' Kept per thread, so the guard below only sees windows being created on the calling thread.
             ''' </summary>
             <Global.System.ThreadStatic()> _
             Private Shared windowsBeingCreated As Hashtable
@@ -55,7 +55,7 @@ Namespace My
             Private Shared Function Create__Instance__(Of T As {New, Window})(ByVal Instance As T) As T
                 If Instance Is Nothing Then
                     If windowsBeingCreated IsNot Nothing Then
-                        ' A window type already recorded on this thread throws rather than
+                        ' A window type still being built on this thread throws rather than
                         ' building a second window.
                         If windowsBeingCreated.ContainsKey(GetType(T)) Then
                             Throw New InvalidOperationException("")
@@ -66,7 +66,11 @@ Namespace My
                     ' Recorded before construction, so a constructor that asks for its own window
                     ' again hits the check above.
                     windowsBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        windowsBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return Instance
                 End If
