@@ -110,14 +110,14 @@ Public Partial Class MainWindow
 			' returns, so the counts and maximum assigned below are ready by then.
 			Me.FileForAnalyze = New FileInfo(dialog.FileName)
 			Me.Title = String.Format("Histogram: {0}", FileForAnalyze.Name)
-			BytesProbabilities = Histogramm()
+			BytesProbabilities = Histogram()
 			Me.MaxHistoValue = BytesProbabilities.Max
 		Else
 			Status = String.Empty
 		End If
 	End Sub
 	
-	Private Function Histogramm() As Integer()
+	Private Function Histogram() As Integer()
 		Dim res(255) As Integer
 		Try
 			Using stream = New FileStream(FileForAnalyze.FullName, FileMode.Open, FileAccess.Read)
@@ -156,11 +156,11 @@ Public Partial Class MainWindow
 	Private _histGeometry As New GeometryGroup
 	Private Sub DoDrawing
 		SyncLock _lock
-			DrawHistogrammm
+			DrawHistogram
 		End SyncLock
 	End Sub
 	
-	Private Sub DrawHistogrammm
+	Private Sub DrawHistogram
 		Dim i As Integer 
 		Dim bt As Double 
 		Dim p1 As Point 
