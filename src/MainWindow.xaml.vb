@@ -55,7 +55,7 @@ Public Partial Class MainWindow
 	Private _status As String = String.Empty
 	
 	
-	Public Property BytesProbabilities As Integer() = New Integer(255) {}
+	Public Property ByteCounts As Integer() = New Integer(255) {}
 	
 	
 	Public Property MaxHistoValue As Integer 
@@ -110,8 +110,8 @@ Public Partial Class MainWindow
 			' returns, so the counts and maximum assigned below are ready by then.
 			Me.FileForAnalyze = New FileInfo(dialog.FileName)
 			Me.Title = String.Format("Histogram: {0}", FileForAnalyze.Name)
-			BytesProbabilities = Histogram()
-			Me.MaxHistoValue = BytesProbabilities.Max
+			ByteCounts = Histogram()
+			Me.MaxHistoValue = ByteCounts.Max
 		Else
 			Status = String.Empty
 		End If
@@ -166,14 +166,14 @@ Public Partial Class MainWindow
 		Dim p1 As Point 
 		Dim p2 As Point 
 		_histGeometry.Children.Clear()
-		Dim UpperBound As Integer = BytesProbabilities.Length - 1
+		Dim UpperBound As Integer = ByteCounts.Length - 1
 		For i = 0 To UpperBound
 			bt = 0.0
 			If IsLog then
 				' Adding 1 makes a zero count give height 0, not negative infinity.
-				bt = Math.Log(BytesProbabilities(i) + 1)
+				bt = Math.Log(ByteCounts(i) + 1)
 			Else
-				bt = BytesProbabilities(i)
+				bt = ByteCounts(i)
 			End If
 			' WPF's y axis points down. Each bar runs from the baseline at MaxHistoValue up to
 			' MaxHistoValue minus its height, and Stretch="Fill" rescales the bounds to the
@@ -203,7 +203,7 @@ Public Partial Class MainWindow
 		' This maps X onto 0..255. For example, X 340 on a 680-wide path gives 127.5, which CInt
 		' rounds to 128.
 		If path.ActualWidth <> 0 Then ByteValue = CInt(p.X * 255 / path.ActualWidth)
-		ByteCount = BytesProbabilities(ByteValue)
+		ByteCount = ByteCounts(ByteValue)
 		Status = String.Format("Byte value = {0:X02}, bytes count = {1}", ByteValue, ByteCount)
 	End Sub
 #End Region
