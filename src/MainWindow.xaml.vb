@@ -104,8 +104,7 @@ Public Partial Class MainWindow
 		dialog.Filter = "Executable files (.exe)|*.exe|All files|*.*"
 		dialog.Title = "Analyze file..."
 
-		Dim result = dialog.ShowDialog
-		If result Then
+		If dialog.ShowDialog Then
 			' Setting this queues the redraw at Normal priority. It runs only after this handler
 			' returns, so the counts and maximum assigned below are ready by then.
 			Me.FileForAnalyze = New FileInfo(dialog.FileName)
@@ -166,9 +165,7 @@ Public Partial Class MainWindow
 		Dim p1 As Point 
 		Dim p2 As Point 
 		_histGeometry.Children.Clear()
-		Dim UpperBound As Integer = ByteCounts.Length - 1
-		For i = 0 To UpperBound
-			bt = 0.0
+		For i = 0 To ByteCounts.Length - 1
 			If IsLog then
 				' Adding 1 makes a zero count give height 0, not negative infinity.
 				bt = Math.Log(ByteCounts(i) + 1)
